@@ -88,7 +88,7 @@ Public Class MainForm
 
                 End Try
             End If
-            Dim finalUri = New Uri(GlobalVariables.weburl(VersionSelectorPublic.selectedVersion.link))
+            Dim finalUri = New Uri(GlobalVariables.weburl(link))
             Dim response As HttpResponseMessage = Await httpClient.GetAsync(finalUri, HttpCompletionOption.ResponseHeadersRead)
             response.EnsureSuccessStatusCode()
             Dim fileSize As Long? = response.Content.Headers.ContentLength
