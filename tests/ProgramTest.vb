@@ -129,19 +129,15 @@ Public MustInherit Class ProgramTest
     End Function
 
     Protected Sub WaitIdle()
-        Dim limit = DateTime.UtcNow.AddSeconds(60)
-        Do Until ui.Idle()
-            Assert.True(DateTime.UtcNow < limit, "the program stayed busy")
-            Thread.Sleep(5)
-        Loop
+        WaitFor(AddressOf ui.Idle)
     End Sub
 
     Protected Sub WaitFor(condition As Func(Of Boolean))
-        Dim limit = DateTime.UtcNow.AddSeconds(30)
+        Dim limit = DateTime.UtcNow.AddSeconds(60)
         Do Until condition()
             Assert.True(DateTime.UtcNow < limit, "timed out")
             ui.Idle()
-            Thread.Sleep(20)
+            Thread.Sleep(10)
         Loop
     End Sub
 

@@ -2,7 +2,7 @@
 ' It serves the files of its data folder by the "path" query parameter, on 127.0.0.1 only. The
 ' program reaches it through the http_proxy setting, so requests come in proxy form:
 ' GET http://download.appxmirror.example:2082/?path=valvatro_compatible_appx%2Fversions.txt HTTP/1.1
-' Usage: Mirror.exe PORT [DATA-FOLDER], the data folder being data/ beside the program by default.
+' Usage: Mirror.exe PORT, serving the folder data/ beside the program.
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
@@ -11,7 +11,7 @@ Imports System.Text
 Module Mirror
     Sub Main(args As String())
         Dim port = Integer.Parse(args(0))
-        Dim data = If(args.Length > 1, args(1), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data"))
+        Dim data = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data")
         Dim listener As New TcpListener(IPAddress.Loopback, port)
         listener.Start()
         Console.WriteLine("Mirror serving " & data & " on 127.0.0.1:" & port)
