@@ -35,6 +35,8 @@ Module GlobalVariables
         p.StartInfo.RedirectStandardError = True
         p.StartInfo.RedirectStandardOutput = True
         p.Start()
+        Dim stdout = p.StandardOutput.ReadToEndAsync()
+        Dim stderr = p.StandardError.ReadToEndAsync()
 
         ' Loop passes are counted as milliseconds. Each Task.Delay(1) usually waits longer, so the
         ' real timeout exceeds timeoutSeconds. With 5 seconds the limit is 5000 passes.
@@ -52,18 +54,21 @@ Module GlobalVariables
         Dim output As New PowershellCommandOutput With {
                  .outputs = New List(Of String)
               }
-        ' Output is read only after the process ends or is killed, so a timed-out run returns what
-        ' was written before the kill.
-        While p.StandardOutput.Peek() > -1
-            output.outputs.Add(Await p.StandardOutput.ReadLineAsync)
+        ' Both streams are read while the process runs, so a full pipe can't stall it; a timed-out run
+        ' returns what was written before the kill.
+        Dim outputReader As New IO.StringReader(Await stdout)
+        While outputReader.Peek() > -1
+            output.outputs.Add(Await outputReader.ReadLineAsync)
         End While
 
         output.errors = New List(Of String)
-        While p.StandardError.Peek() > -1
-            output.errors.Add(Await p.StandardError.ReadLineAsync)
+        Dim errorReader As New IO.StringReader(Await stderr)
+        While errorReader.Peek() > -1
+            output.errors.Add(Await errorReader.ReadLineAsync)
         End While
 
         output.TimedOut = timedout
+        p.Dispose()
         Return output
     End Function
 

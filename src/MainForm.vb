@@ -71,7 +71,7 @@ Public Class MainForm
         Catch ex As Exception
         End Try
         Await VersionSelectorPublic.UpdateVersionList()
-        If VersionSelectorPublic.selectedVersion Is Nothing Then
+        If VersionSelectorPublic.selectedVersion Is Nothing AndAlso VersionSelectorPublic.minecraftVersions.Count > 0 Then
             VersionSelectorPublic.selectedVersion = VersionSelectorPublic.minecraftVersions.Last
             SelectedVersionLabel.Text = "Selected version: " + VersionSelectorPublic.selectedVersion.name
         End If
@@ -92,7 +92,7 @@ Public Class MainForm
             Dim response As HttpResponseMessage = Await httpClient.GetAsync(finalUri, HttpCompletionOption.ResponseHeadersRead)
             response.EnsureSuccessStatusCode()
             Dim fileSize As Long? = response.Content.Headers.ContentLength
-            Dim total As Long = fileSize
+            Dim total As Long = fileSize.GetValueOrDefault()
             Dim totalDownloaded As Long = 0
             Dim showProgress = total > 0
             Dim totalRead As Long = -1
@@ -145,12 +145,12 @@ Public Class MainForm
             If store Then
                 ProgressLabel.Text = "Installing StoreEngagement..."
                 installingAppx = True
-                Dim installStore = Await GlobalVariables.powershellcommand("Add-AppxPackage -Path " + filepath, 60)
+                Dim installStore = Await GlobalVariables.powershellcommand("Add-AppxPackage -Path """ + filepath + """", 60)
                 installingAppx = False
-                If installStore.outputs.Count = 0 And Not installStore.TimedOut Then
+                If installStore.outputs.Count = 0 And installStore.errors.Count = 0 And Not installStore.TimedOut Then
                     installingAppx = False
                 Else
-                    MsgBox("Microsoft StoreEngagement (minecraft dependency) installation failed." + vbCrLf + String.Join(vbCrLf, installStore.outputs))
+                    MsgBox("Microsoft StoreEngagement (minecraft dependency) installation failed." + vbCrLf + String.Join(vbCrLf, installStore.outputs.Concat(installStore.errors)))
                     installingAppx = False
                     Return False
                 End If
@@ -167,13 +167,13 @@ Public Class MainForm
             If vc Then
                 ProgressLabel.Text = "Installing VCLibs..."
                 installingAppx = True
-                Dim vcAppx = GlobalVariables.powershellcommand("Add-AppxPackage -Path " + filepath, 60)
+                Dim vcAppx = GlobalVariables.powershellcommand("Add-AppxPackage -Path """ + filepath + """", 60)
                 Dim installVC = Await vcAppx
                 installingAppx = False
-                If installVC.outputs.Count = 0 And Not installVC.TimedOut Then
+                If installVC.outputs.Count = 0 And installVC.errors.Count = 0 And Not installVC.TimedOut Then
                     installingAppx = False
                 Else
-                    MsgBox("VCLibs (minecraft dependency) installation failed." + vbCrLf + String.Join(vbCrLf, installVC.outputs))
+                    MsgBox("VCLibs (minecraft dependency) installation failed." + vbCrLf + String.Join(vbCrLf, installVC.outputs.Concat(installVC.errors)))
                     installingAppx = False
                     Return False
                 End If
@@ -190,7 +190,7 @@ Public Class MainForm
     Private Async Sub Button2_Click(sender As Object, e As EventArgs) Handles LaunchButton.Click
         SelectedVersionLabel.Select()
         SelectedVersionLabel.Focus()
-        If VersionSelectorPublic.selectedVersion.Equals(Nothing) Then
+        If VersionSelectorPublic.selectedVersion Is Nothing Then
             MsgBox("Please select a version!")
             Return
         End If
@@ -275,7 +275,7 @@ Public Class MainForm
                 Exit For
             End If
         Next
-        If (index > -1) Then
+        If (index > -1) AndAlso out.errors(index).Contains("At line:") Then
             Do While out.errors.Count > index
                 out.errors.RemoveAt(index)
             Loop

@@ -1,5 +1,9 @@
 Public Class VersionSelector
     Private Sub ReloadFromVersions(ByRef versionlist As List(Of VersionSelectorPublic.MinecraftVersion))
+        For Each oldButton As Control In FlowLayoutPanel1.Controls.Cast(Of Control)().ToList()
+            oldButton.Dispose()
+            oldButton.Font.Dispose()
+        Next
         FlowLayoutPanel1.Controls.Clear()
         Dim offset As Boolean = False
         For Each v In versionlist

@@ -24,6 +24,39 @@ Public Class InstallTests
         Assert.Equal(written, Directory.GetFiles(Packages).ToDictionary(Function(f) f, Function(f) File.GetLastWriteTimeUtc(f)))
     End Sub
 
+    <Fact>
+    Public Sub StartStopsAtADependencyThatFailsToInstall()
+        ' Windows refuses StoreEngagement: its registry entry here can't be written.
+        Directory.CreateDirectory(Path.Combine(Packages, "Microsoft.Services.Store.Engagement"))
+        StartProgram()
+        Dim message = Assert.Single(Messages)
+        Assert.StartsWith("Microsoft StoreEngagement (minecraft dependency) installation failed." & vbCrLf & "Add-AppxPackage : ", message)
+        Assert.Equal("", Registered("Microsoft.VCLibs.140.00"))
+    End Sub
+
+    <Fact>
+    Public Async Function PowershellCommandTakesOutputLargerThanThePipe() As Task
+        Register("Large")
+        File.AppendAllText(Path.Combine(Packages, "Large"), New String("x"c, 200000))
+        Dim listing = Await GlobalVariables.powershellcommand("Get-AppPackage Large", 5)
+        Assert.False(listing.TimedOut)
+        Assert.Equal("Name : Large" & New String("x"c, 200000), Assert.Single(listing.outputs))
+    End Function
+
+    <Fact>
+    Public Sub LaunchAsksForAVersionWhenTheMirrorIsDownAndNoneIsSaved()
+        Register("Microsoft.Services.Store.Engagement", "Microsoft.VCLibs.140.00")
+        StandIns.StopMirror()
+        Try
+            Dim form = StartProgram()
+            form.LaunchButton.PerformClick()
+            WaitIdle()
+            Assert.Equal({"Please select a version!"}, Messages)
+        Finally
+            StandIns.StartMirror()
+        End Try
+    End Sub
+
     ' Saves 1.20.81 as the selected version with its Appx in Versions/, and starts the program.
     Private Function StartWithDownloadedVersion() As MainForm
         Register("Microsoft.Services.Store.Engagement", "Microsoft.VCLibs.140.00")

@@ -109,6 +109,9 @@ Public MustInherit Class ProgramTest
     Private ReadOnly ui As New TestUiContext()
     Private ReadOnly previousFolder As String = Directory.GetCurrentDirectory()
     Private ReadOnly previousContext As SynchronizationContext = SynchronizationContext.Current
+    ' The text of each message box that the program showed; a timer closes them as they open.
+    Protected ReadOnly Messages As New List(Of String)
+    Private WithEvents messageCloser As New System.Windows.Forms.Timer With {.Interval = 10}
 
     Protected Sub New(standIns As StandIns)
         Me.StandIns = standIns
@@ -122,11 +125,20 @@ Public MustInherit Class ProgramTest
 
     Protected Function StartProgram() As MainForm
         SynchronizationContext.SetSynchronizationContext(ui)
+        messageCloser.Start()
         Dim form = CType(New StartProbe().CreateMainForm(), MainForm)
         form.Show()
         WaitIdle()
         Return form
     End Function
+
+    ' Mono's message box is a form that keeps its text in the field msgbox_text.
+    Private Sub CloseMessageBoxes() Handles messageCloser.Tick
+        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
+            Messages.Add(CStr(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box)))
+            box.Close()
+        Next
+    End Sub
 
     Protected Sub WaitIdle()
         WaitFor(AddressOf ui.Idle)
@@ -157,6 +169,7 @@ Public MustInherit Class ProgramTest
             form.Close()
         Next
         WaitIdle()
+        messageCloser.Dispose()
         Minecraft.Kill()
         SynchronizationContext.SetSynchronizationContext(previousContext)
         Directory.SetCurrentDirectory(previousFolder)

@@ -53,8 +53,10 @@ Public Class VersionTests
         form.SelectVersionButton.PerformClick()
         WaitIdle()
         Dim selector = FenvoVia.My.MyProject.Forms.VersionSelector
-        Assert.Equal(3, selector.FlowLayoutPanel1.Controls.Count)
+        Dim listed = selector.FlowLayoutPanel1.Controls.Cast(Of Button)().ToList()
+        Assert.Equal(3, listed.Count)
         selector.TextBox1.Text = "1.20"
+        Assert.All(listed, Sub(old) Assert.True(old.IsDisposed))
         Dim button = Assert.Single(selector.FlowLayoutPanel1.Controls.Cast(Of Button)())
         button.PerformClick()
         WaitIdle()
