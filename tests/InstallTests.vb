@@ -1,5 +1,4 @@
 Imports System.IO
-Imports FenvoVia
 Imports Xunit
 
 Public Class InstallTests

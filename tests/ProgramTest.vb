@@ -2,7 +2,6 @@ Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Threading
-Imports FenvoVia
 Imports Xunit
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
