@@ -9,7 +9,7 @@ Public Class MainForm
         Dim value As Integer = CInt(key.GetValue("AppsUseLightTheme", 1))
         Return value <> 0
     End Function
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles SelectVersionButton.Click
+    Private Sub SelectVersionButton_Click(sender As Object, e As EventArgs) Handles SelectVersionButton.Click
         SelectedVersionLabel.Select()
         SelectedVersionLabel.Focus()
         VersionSelector.Show()
@@ -51,7 +51,7 @@ Public Class MainForm
             MsgBox("Please wait for the Appx to finish installing" & vbCrLf & "This system is fragile and broken enough when you let it do what it needs" & vbCrLf & "Interupting it might cause damages to your windows intall so lets wait :)")
         End If
     End Sub
-    Private Async Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Async Sub MainForm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Directory.SetCurrentDirectory(".")
         SelectedVersionLabel.Select()
         Try
@@ -187,7 +187,7 @@ Public Class MainForm
         End If
         Return True
     End Function
-    Private Async Sub Button2_Click(sender As Object, e As EventArgs) Handles LaunchButton.Click
+    Private Async Sub LaunchButton_Click(sender As Object, e As EventArgs) Handles LaunchButton.Click
         SelectedVersionLabel.Select()
         SelectedVersionLabel.Focus()
         If VersionSelectorPublic.selectedVersion Is Nothing Then

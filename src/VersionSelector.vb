@@ -9,7 +9,7 @@ Public Class VersionSelector
         For Each v In versionlist
             Dim nButton As New Button
             nButton.Text = v.name
-            AddHandler nButton.Click, Sub(senderr, ee)
+            AddHandler nButton.Click, Sub(sender, e)
                                           ' Writes the name and the link on two lines separated by
                                           ' LF. The relative Versions folder must already exist,
                                           ' or WriteAllText throws.
@@ -63,7 +63,7 @@ Public Class VersionSelector
     ''' Wired to HandleCreated rather than Load. The cached list is shown at once, then refreshed
     ''' after the await; the form stays usable while the update runs.
     ''' </summary>
-    Private Async Sub VersionSelector_Load(sender As Object, e As EventArgs) Handles Me.HandleCreated
+    Private Async Sub VersionSelector_HandleCreated(sender As Object, e As EventArgs) Handles Me.HandleCreated
         Me.Text = "Loading Versions..."
         TextBox1.Select()
         TextBox1.Text = "Search..."
