@@ -95,19 +95,19 @@ Public Class MainForm
             Dim total As Long = fileSize.GetValueOrDefault()
             Dim totalDownloaded As Long = 0
             Dim showProgress = total > 0
-            Dim totalRead As Long = -1
+            Dim readCount As Long = -1
             Dim doDownload = True
             Dim bytesRead As Long = 0
-            Dim smoothMode As Long = 0
+            Dim emptyReads As Long = 0
             Dim buffer As Byte() = New Byte(8192) {}
             Using contentStream As Stream = Await response.Content.ReadAsStreamAsync()
                 Using fileStream As New FileStream(filepath, FileMode.OpenOrCreate, FileAccess.Write)
                     Do While doDownload
                         bytesRead = Await contentStream.ReadAsync(buffer, 0, buffer.Length)
-                        totalRead += 1
+                        readCount += 1
                         If bytesRead = 0 Then
-                            smoothMode += 1
-                            If smoothMode > 10 Then
+                            emptyReads += 1
+                            If emptyReads > 10 Then
                                 doDownload = False
                                 DownloadProgressed(name, totalDownloaded + bytesRead, totalDownloaded + bytesRead)
                                 Continue Do
@@ -116,7 +116,7 @@ Public Class MainForm
                         End If
                         Await fileStream.WriteAsync(buffer, 0, bytesRead)
                         totalDownloaded += bytesRead
-                        If totalRead Mod 50 = 0 Then
+                        If readCount Mod 50 = 0 Then
                             If showProgress Then
                                 DownloadProgressed(name, totalDownloaded, total)
                             Else

@@ -21,11 +21,11 @@ Public Class Minecraft
     ''' </summary>
     Public Shared Function StartWait() As Boolean
         Shell("explorer.exe shell:appsFolder\Microsoft.MinecraftUWP_8wekyb3d8bbwe!App", AppWinStyle.MinimizedFocus, False)
-        Dim minute As Integer = 0
+        Dim polls As Integer = 0
         While Process.GetProcessesByName("Minecraft.Windows").Length = 0
             Threading.Thread.Sleep(2)
-            minute += 1
-            If minute = 100 Then
+            polls += 1
+            If polls = 100 Then
                 Return False
             End If
         End While
@@ -48,11 +48,11 @@ Public Class Minecraft
     ''' </summary>
     Public Shared Async Function StartWaitAsync() As Task(Of Boolean)
         Shell("explorer.exe shell:appsFolder\Microsoft.MinecraftUWP_8wekyb3d8bbwe!App", AppWinStyle.MinimizedFocus, False)
-        Dim minute As Integer = 0
+        Dim polls As Integer = 0
         While Process.GetProcessesByName("Minecraft.Windows").Length = 0
             Await Task.Delay(2)
-            minute += 1
-            If minute = 100 Then
+            polls += 1
+            If polls = 100 Then
                 Return False
             End If
         End While
