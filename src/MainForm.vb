@@ -167,8 +167,7 @@ Public Class MainForm
             If vc Then
                 ProgressLabel.Text = "Installing VCLibs..."
                 installingAppx = True
-                Dim vcAppx = GlobalVariables.powershellcommand("Add-AppxPackage -Path """ + filepath + """", 60)
-                Dim installVC = Await vcAppx
+                Dim installVC = Await GlobalVariables.powershellcommand("Add-AppxPackage -Path """ + filepath + """", 60)
                 installingAppx = False
                 If installVC.outputs.Count = 0 And installVC.errors.Count = 0 And Not installVC.TimedOut Then
                     installingAppx = False

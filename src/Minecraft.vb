@@ -8,7 +8,7 @@ Public Class Minecraft
         Try
             ' True only means no exception was raised; if no window is titled "Minecraft", the
             ' call still returns True.
-            SetForegroundWindow(FindWindow(CType(0, IntPtr), "Minecraft"))
+            SetForegroundWindow(FindWindow(IntPtr.Zero, "Minecraft"))
             Return True
         Catch ex As Exception
         End Try

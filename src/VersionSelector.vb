@@ -45,8 +45,7 @@ Public Class VersionSelector
     End Sub
 
     Private Sub TextBox1_TextChanged(sender As Object, e As EventArgs) Handles TextBox1.TextChanged
-        Dim versions = VersionSelectorPublic.SortVersions(TextBox1.Text)
-        ReloadFromVersions(versions)
+        ReloadFromVersions(VersionSelectorPublic.SortVersions(TextBox1.Text))
     End Sub
 
     Private Sub TextBox1_Click(sender As Object, e As EventArgs) Handles TextBox1.Click
@@ -72,8 +71,7 @@ Public Class VersionSelector
         ReloadFromVersions(VersionSelectorPublic.minecraftVersions)
         Await VersionSelectorPublic.UpdateVersionList()
         ' Filters with whatever the box holds now, so text typed during the update is kept.
-        Dim versions = VersionSelectorPublic.SortVersions(TextBox1.Text)
-        ReloadFromVersions(versions)
+        ReloadFromVersions(VersionSelectorPublic.SortVersions(TextBox1.Text))
         Me.Text = "Version Selector"
     End Sub
 
